@@ -44,6 +44,7 @@ Module fnct_app
     'logs
     Public Const reject_file As String = "reject.log"
     Public Const usr_file As String = "usr_log.txt"
+    Public Const contact_file As String = "contact_info.txt"
 
     'private
     Public Const lic_file As String = "gwlic.lic"
@@ -549,27 +550,62 @@ Fin:
                 End Try
 
             Case 1
-                Try
-                    Using file_stream As Stream = New FileStream(app_path & usr_file, FileMode.Open, FileAccess.Read)
-                        Using filecontent As StreamContent = New StreamContent(file_stream)
-                            Using formData As MultipartFormDataContent = New MultipartFormDataContent
-                                formData.Add(filecontent, "file", usr_file)
-                                Using response As Net.Http.HttpResponseMessage = http_client.PostAsync(http_handler, formData).Result
-                                    If Not response.IsSuccessStatusCode Then
-                                        reject_msg &= vbLf & "Server Error " & CStr(response.StatusCode) & ": " & response.ReasonPhrase
-                                        reject_msg &= vbLf & response.RequestMessage.ToString
-                                        Ercd = -19
-                                    End If
-                                End Using
-                            End Using
-                        End Using
-                    End Using
-                Catch ex As Exception
-                    reject_msg &= Chr(10) & ex.GetBaseException.Message
-                    Ercd = -18
-                End Try
+                Ercd = Http_Upload(usr_file)
         End Select
 
+        Return Ercd
+    End Function
+
+    'uploads a file in app_path as the "file" part of a multipart POST to http_handler
+    Public Function Http_Upload(ByVal up_file As String) As Short
+        Dim Ercd As Short
+        Ercd = 0
+        Try
+            Using file_stream As Stream = New FileStream(app_path & up_file, FileMode.Open, FileAccess.Read)
+                Using filecontent As StreamContent = New StreamContent(file_stream)
+                    Using formData As MultipartFormDataContent = New MultipartFormDataContent
+                        formData.Add(filecontent, "file", up_file)
+                        Using response As Net.Http.HttpResponseMessage = http_client.PostAsync(http_handler, formData).Result
+                            If Not response.IsSuccessStatusCode Then
+                                reject_msg &= vbLf & "Server Error " & CStr(response.StatusCode) & ": " & response.ReasonPhrase
+                                reject_msg &= vbLf & response.RequestMessage.ToString
+                                Ercd = -19
+                            End If
+                        End Using
+                    End Using
+                End Using
+            End Using
+        Catch ex As Exception
+            reject_msg &= Chr(10) & ex.GetBaseException.Message
+            Ercd = -18
+        End Try
+        Return Ercd
+    End Function
+
+    'writes the contact details to contact_file and uploads it (-41/-42: no name/e-mail)
+    Public Function Contact_IO(ByVal name As String, ByVal email As String) As Short
+        Dim FHdl As Short, Ercd As Short
+        If Trim(name) = "" Then Return -41
+        If Trim(email) = "" Then Return -42
+        Try
+            FHdl = FreeFile()
+            FileOpen(FHdl, app_path & contact_file, OpenMode.Output, OpenAccess.Default)
+            PrintLine(FHdl, contact_licensee)
+            PrintLine(FHdl, contact_cid)
+            PrintLine(FHdl, name)
+            PrintLine(FHdl, email)
+            FileClose(FHdl)
+            If IsNothing(http_client) Then Http_Client_Open()
+        Catch ex As Exception
+            FileClose(FHdl)
+            reject_msg &= Chr(10) & ex.GetBaseException.Message
+            Return -43
+        End Try
+        Ercd = Http_Upload(contact_file)
+        Try
+            If File.Exists(app_path & contact_file) Then Kill(app_path & contact_file)
+        Catch ex As Exception
+        End Try
         Return Ercd
     End Function
 
@@ -836,14 +872,7 @@ FinEx:
         End Select
         lic_folder = http_root & prog_id & "/lic/" & lic_cid & "/"
         Try
-            http_client = New HttpClient
-            http_client.Timeout = TimeSpan.FromSeconds(60)
-            With http_client.DefaultRequestHeaders
-                .Add("cid", lic_cid)
-                .Add("verno", verno_lic_bin)
-                .CacheControl = New CacheControlHeaderValue
-                .CacheControl.NoCache = True
-            End With
+            Http_Client_Open()
         Catch ex As Exception
             reject_msg &= Chr(10) & ex.GetBaseException.Message
             Ercd = -100
@@ -1169,6 +1198,17 @@ ShowUsr:
         Application.DoEvents()
         Return Ercd
     End Function
+
+    Public Sub Http_Client_Open()
+        http_client = New HttpClient
+        http_client.Timeout = TimeSpan.FromSeconds(60)
+        With http_client.DefaultRequestHeaders
+            .Add("cid", lic_cid)
+            .Add("verno", verno_lic_bin)
+            .CacheControl = New CacheControlHeaderValue
+            .CacheControl.NoCache = True
+        End With
+    End Sub
 
     Public Async Function Get_File_Update(ByVal file_name As String, ByVal update_path As String) As Task(Of Short)
         Dim Ercd As Short
