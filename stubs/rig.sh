@@ -23,8 +23,8 @@ setup() {  # $1: the folder that holds gw100.exe
   # the licence and support server, reached under http_root's host name
   mkdir -p "$run"
   grep -q "[[:space:]]$host\$" /etc/hosts || echo "127.0.0.1 $host" >> /etc/hosts
-  if [ ! -f "$run/cert.pem" ]; then
-    openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=$host" \
+  if [ ! -f "$run/cert.pem" ]; then  # a subject of its own, so that Mono's store finds this one by name
+    openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/O=stand-in $(date +%s%N)/CN=$host" \
       -addext "subjectAltName=DNS:$host" -keyout "$run/key.pem" -out "$run/cert.pem" 2>/dev/null
     cert-sync --quiet "$run/cert.pem"
   fi
