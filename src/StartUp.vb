@@ -106,10 +106,7 @@ Public Class StartUp
         ContactInfo.ShowDialog()
     End Sub
 
-    ''' <summary>
-    ''' Bound to DoubleClick, unlike lbl_user's single Click.
-    ''' </summary>
-    Private Sub Lbl_Msg_Click(sender As Object, e As EventArgs) Handles lbl_msg.DoubleClick
+    Private Sub Lbl_Msg_DoubleClick(sender As Object, e As EventArgs) Handles lbl_msg.DoubleClick
         Show_Order(sender.text)
     End Sub
 
