@@ -16,8 +16,7 @@ Public Class StartUp
     ''' </summary>
     Private Sub StartUp_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Try
-            Dim ret As Int16
-            ret = Shell(app_path + "gw_update", AppWinStyle.NormalFocus, False)
+            Shell(app_path + update_exe, AppWinStyle.NormalFocus, False)
         Catch ex As Exception
 
         End Try
@@ -81,7 +80,7 @@ Public Class StartUp
         Try
             ' With Wait=True this blocks until GASWorkS exits, then Shell returns 0 and the form
             ' closes.
-            ret = Shell(app_path + "GASWorkS.exe /-lic" & Format(update_ftp, "") & lic_name & vbLf & lic_cid & vbLf & Format(lic.node_cnt, "") & vbLf & start_mode & vbLf, AppWinStyle.NormalFocus, True)
+            ret = Shell(app_path + app_name & ".exe /-lic" & Format(update_ftp, "") & lic_name & vbLf & lic_cid & vbLf & Format(lic.node_cnt, "") & vbLf & start_mode & vbLf, AppWinStyle.NormalFocus, True)
             If ret = 0 Then
                 Close()
             End If
