@@ -401,8 +401,7 @@ SignEx:
 
         If InStr(1, lbl_str, "sales@calritec.example", vbTextCompare) Then
             Try
-                Dim res As Integer = 0
-                res = ShellExecute(StartUp.Handle.ToInt32, "OPEN", http_order_pdf, "", "", 1)
+                ShellExecute(StartUp.Handle.ToInt32, "OPEN", http_order_pdf, "", "", 1)
             Catch ex As Exception
 
             End Try
@@ -633,7 +632,7 @@ Fin:
                                    ByVal update_path As String, _
                                    ByVal update_file As String) As Long
 
-        Dim api_path As String, local_date As String
+        Dim local_date As String
         Dim file_date As Long, update_str As String
         Dim req_msg As HttpRequestMessage
 
@@ -642,13 +641,12 @@ Fin:
         req_msg = New HttpRequestMessage(HttpMethod.Head, update_path & update_file)
         Ck_File_Update = 0
         'get local file timestamps or set to dummy value if not exist
-        api_path = app_path
-        If Not File.Exists(api_path & local_file) Then
+        If Not File.Exists(app_path & local_file) Then
             Ck_File_Update = -1
             GoTo FinEx
         Else
             Try
-                local_date = FileDateTime(api_path & local_file).ToUniversalTime()
+                local_date = FileDateTime(app_path & local_file).ToUniversalTime()
             Catch ex As Exception
                 Ck_File_Update = -2
                 GoTo FinEx
@@ -700,19 +698,15 @@ FinEx:
 
     Public Function Reject_IO(ByVal err_code As Short, ByVal err_msg As String) As Short
         Dim FHdl As Short, Ercd As Integer
-        Dim Loc_Path As String
         Dim Nw_Date As String
-        Dim File_String As String
-        File_String = ""
 
         Ercd = 0
         Call Set_App_Wait(-1)
-        Loc_Path = app_path
         Nw_Date = Now().ToString("", Globalization.CultureInfo.InvariantCulture)
 
         Try
             FHdl = FreeFile()
-            FileOpen(FHdl, Loc_Path & reject_file, OpenMode.Append, OpenAccess.Default)
+            FileOpen(FHdl, app_path & reject_file, OpenMode.Append, OpenAccess.Default)
             PrintLine(FHdl, StrDup(20, "-"))
             PrintLine(FHdl, Nw_Date)
             PrintLine(FHdl, StrDup(20, "-"))
