@@ -29,6 +29,7 @@ setup() {  # $1: the folder that holds gw100.exe
     cert-sync --quiet "$run/cert.pem"
   fi
   if ! { [ -f "$run/server.pid" ] && kill -0 "$(cat "$run/server.pid")" 2>/dev/null; }; then
+    pkill -f "python3 .*/stubs/server.py" && sleep 1  # another checkout's server holds the port
     nohup python3 "$stubs/server.py" "$run/cert.pem" "$run/key.pem" "$run/store" "$run/server.log" \
       >> "$run/server.err" 2>&1 &
     echo $! > "$run/server.pid"
